@@ -17,7 +17,7 @@ dotnet build src/App.vbproj -nologo -v q
 pg_ctlcluster 15 main start 2>/dev/null || true
 psql_pg() { su postgres -c "psql -qtAX $*"; }
 [ "$(psql_pg "-c \"SELECT 1 FROM pg_roles WHERE rolname = 'emr'\"")" = 1 ] || psql_pg "-c \"CREATE ROLE emr LOGIN PASSWORD 'emr'\""
-[ "${1:-}" = test ] && psql_pg "-c 'DROP DATABASE IF EXISTS emr'"
+[ "${1:-}" = test ] && psql_pg "-c 'DROP DATABASE IF EXISTS emr WITH (FORCE)'"
 if [ "$(psql_pg "-c \"SELECT 1 FROM pg_database WHERE datname = 'emr'\"")" != 1 ]; then
     psql_pg "-c 'CREATE DATABASE emr OWNER emr'"
     PGPASSWORD=emr psql -q -h localhost -U emr -d emr -v ON_ERROR_STOP=1 -f src/App_Data/schema.sql

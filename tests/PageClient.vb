@@ -43,6 +43,11 @@ Public Class PageClient
         Return Page.QuerySelectorAll($"#{Grid} tr").FirstOrDefault(Function(r) r.TextContent.Contains(Text))
     End Function
 
+    ''' <summary>The link or field of the grid's row in edit mode whose id in the markup is Id.</summary>
+    Public Function InEditRow(ByVal Grid As String, ByVal Id As String) As AngleSharp.Dom.IElement
+        Return Page.QuerySelector($"#{Grid} a[id*=lnkUpdate]").Closest("tr").QuerySelector($"[id*={Id}]")
+    End Function
+
     ''' <summary>Posts the form as __doPostBack(Target, Argument) does, or as a click on the submit button named Button.</summary>
     Public Sub Post(ByVal Target As String, Optional ByVal Argument As String = "", Optional ByVal Button As IHtmlElement = Nothing)
         DirectCast(Field("", "__EVENTTARGET"), IHtmlInputElement).Value = Target
@@ -67,10 +72,10 @@ Public Class PageClient
         Post("BtnShow")
     End Sub
 
-    Public Shared Function Scalar(ByVal Sql As String) As Object
+    Public Shared Function Scalar(ByVal Sql As String) As String
         Using con As New NpgsqlConnection("Host=localhost;Database=emr;Username=emr;Password=emr"), cmd As New NpgsqlCommand(Sql, con)
             con.Open()
-            Return cmd.ExecuteScalar()
+            Return Convert.ToString(cmd.ExecuteScalar())
         End Using
     End Function
 End Class
