@@ -86,7 +86,7 @@
                         <asp:TemplateField HeaderText="Status">
                             <ItemTemplate><%# Eval("DTC_STATUS").ToString() == "N" ? "Inactive" : "Active" %></ItemTemplate>
                             <EditItemTemplate>
-                                <span id="RowStatus"><select id="SelectStatus" runat="server" value='<%# Eval("DTC_STATUS").ToString() == "N" ? "Inactive" : "Active" %>'><option>Active</option><option>Inactive</option></select></span>
+                                <span id="RowStatus"><select id="SelectStatus" runat="server" datasource='<%# Eval("DTC_STATUS").ToString() == "N" ? new[] { "Inactive", "Active" } : new[] { "Active", "Inactive" } %>' /></span>
                                 <span id="RowDelete"><input type="checkbox" id="chkdelete" runat="server" value='<%# Eval("SlNo") %>' onclick="deleteTemplate(this)" />Delete</span>
                             </EditItemTemplate>
                         </asp:TemplateField>
@@ -128,7 +128,7 @@
                         <asp:TemplateField HeaderText="Status">
                             <ItemTemplate><%# Eval("DTC_STATUS").ToString() == "N" ? "Inactive" : "Active" %></ItemTemplate>
                             <EditItemTemplate>
-                                <span id="RowStatus"><select id="SelectStatus" runat="server" value='<%# Eval("DTC_STATUS").ToString() == "N" ? "Inactive" : "Active" %>'><option>Active</option><option>Inactive</option></select></span>
+                                <span id="RowStatus"><select id="SelectStatus" runat="server" datasource='<%# Eval("DTC_STATUS").ToString() == "N" ? new[] { "Inactive", "Active" } : new[] { "Active", "Inactive" } %>' /></span>
                                 <span id="RowDelete" style="display: none"><input type="checkbox" id="chkdelete" runat="server" /></span>
                             </EditItemTemplate>
                         </asp:TemplateField>
