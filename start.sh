@@ -5,7 +5,7 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 root=$PWD
-export DEBIAN_FRONTEND=noninteractive MONO_IOMAP=all
+export DEBIAN_FRONTEND=noninteractive
 packages="mono-fastcgi-server4 mono-mcs libmono-system-web-extensions4.0-cil libmono-system-web-services4.0-cil libmono-system-data4.0-cil nginx postgresql"
 [ "${1:-}" = test ] && packages="$packages chromium chromium-driver"
 if ! dpkg -s $packages >/dev/null 2>&1; then
@@ -45,7 +45,7 @@ http {
 CONF
 sleep 1
 nohup fastcgi-mono-server4 /applications=/:"$root/src" /socket=tcp:127.0.0.1:9000 >/tmp/emr-mono.log 2>&1 &
-nginx -c /tmp/emr-nginx.conf
+nginx -c /tmp/emr-nginx.conf </dev/null >/dev/null 2>&1
 for i in $(seq 60); do
     curl -sf -o /dev/null http://127.0.0.1:8080/EMR_DischargeMaster.aspx && break
     sleep 2

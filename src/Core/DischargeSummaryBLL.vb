@@ -74,8 +74,8 @@ Namespace Cylaza.Sysatro.CAS.Core
                             .SlNo, .DpCode, .DisplayDescRpt, CInt(Val(.SortOrderRpt)), .TemplateReqd, .DeathSumSel)
                         Execute(con, "DELETE FROM discharge_report WHERE dtc_tslno = @p0 AND dp_code = @p1", .SlNo, .DpCode)
                         If .Selected = 1 Then
-                            Execute(con, "INSERT INTO discharge_report (dp_code, dtc_tslno, dtc_desc, dtc_dbcolumnname, dtc_displaydesc, dtn_sortorder, dtc_custom, dtc_status, dtc_uscode, dtd_eddate) " &
-                                "SELECT dp_code, slno, dtc_desc, dtc_dbcolumnname, dtc_displaydescrpt, dtn_sortorderrpt, dtc_custom, @p2, @p3, @p4 FROM discharge_template WHERE slno = @p0 AND dp_code = @p1",
+                            Execute(con, "INSERT INTO discharge_report (dp_code, dtc_tslno, dtc_desc, dtc_dbcolumnname, dtc_displaydesc, dtn_sortorder, dtc_status, dtc_uscode, dtd_eddate) " &
+                                "SELECT dp_code, slno, dtc_desc, dtc_dbcolumnname, dtc_displaydescrpt, dtn_sortorderrpt, @p2, @p3, @p4 FROM discharge_template WHERE slno = @p0 AND dp_code = @p1",
                                 .SlNo, .DpCode, .Status, .USCode, CDate(.EDate))
                         End If
                     End With
