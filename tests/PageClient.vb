@@ -48,6 +48,16 @@ Public Class PageClient
         Return Page.QuerySelector($"#{Grid} a[id*=lnkUpdate]").Closest("tr").QuerySelector($"[id*={Id}]")
     End Function
 
+    ''' <summary>Clicks Edit on the grid's row that shows Text.</summary>
+    Public Sub Edit(ByVal Grid As String, ByVal Text As String)
+        Follow(Row(Grid, Text).QuerySelector("a[id*=lnkEdit]"))
+    End Sub
+
+    ''' <summary>Types Value into the text box of the grid's row in edit mode whose id in the markup is Id.</summary>
+    Public Sub SetEditText(ByVal Grid As String, ByVal Id As String, ByVal Value As String)
+        DirectCast(InEditRow(Grid, Id), IHtmlInputElement).Value = Value
+    End Sub
+
     ''' <summary>Posts the form as __doPostBack(Target, Argument) does, or as a click on the submit button named Button.</summary>
     Public Sub Post(ByVal Target As String, Optional ByVal Argument As String = "", Optional ByVal Button As IHtmlElement = Nothing)
         DirectCast(Field("", "__EVENTTARGET"), IHtmlInputElement).Value = Target

@@ -38,7 +38,7 @@ Public Class ReportTests
         Dim log As String = Path.Combine(PageClient.Root, "src/App_Data/error.log")
         Dim before As Integer = If(File.Exists(log), File.ReadAllLines(log).Length, 0)
         Dim client As New PageClient
-        client.Follow(client.Row("grdDischargeMast", "Final Diagnosis").QuerySelector("a[id*=lnkEdit]"))
+        client.Edit("grdDischargeMast", "Final Diagnosis")
         client.Click(client.Field("", "btSave"))
         Assert.Contains("ShowError('Warning','Please update editted row');", client.Source)
         Assert.Contains(File.ReadAllLines(log).Skip(before), Function(l) l.Contains("Method : btSave_Click"))
@@ -67,9 +67,9 @@ Public Class ReportTests
         For Each c In {({"", "1"}, "Must Enter Required Title"), ({"t", ""}, "Must Enter Sort Order"), ({"t", "123"}, "Sort Order not more than two digits")}
             client = New PageClient
             client.Show("GEN")
-            client.Follow(client.Row(Grid, "Checked Section").QuerySelector("a[id*=lnkEdit]"))
-            CType(client.InEditRow(Grid, "txtEditReqTitle"), IHtmlInputElement).Value = c.Item1(0)
-            CType(client.InEditRow(Grid, "txtSortOrder"), IHtmlInputElement).Value = c.Item1(1)
+            client.Edit(Grid, "Checked Section")
+            client.SetEditText(Grid, "txtEditReqTitle", c.Item1(0))
+            client.SetEditText(Grid, "txtSortOrder", c.Item1(1))
             client.Follow(client.InEditRow(Grid, "lnkUpdate"))
             Assert.Contains($"ShowError('Error','{c.Item2}", client.Source)
         Next
@@ -81,12 +81,12 @@ Public Class ReportTests
         PageClient.Scalar("INSERT INTO discharge_report (dp_code, dtc_desc, dtc_displaydesc, dtn_sortorder) VALUES ('GEN', 'Course', 'Hospital Course', 2)")
         Dim client As New PageClient
         client.Show("GEN")
-        client.Follow(client.Row(Grid, "Hospital Course").QuerySelector("a[id*=lnkEdit]"))
+        client.Edit(Grid, "Hospital Course")
         client.Follow(client.InEditRow(Grid, "lnkCancel"))
         Assert.Null(client.Page.QuerySelector($"#{Grid} a[id*=lnkUpdate]"))
-        client.Follow(client.Row(Grid, "Hospital Course").QuerySelector("a[id*=lnkEdit]"))
-        CType(client.InEditRow(Grid, "txtEditReqTitle"), IHtmlInputElement).Value = "Course In Hospital"
-        CType(client.InEditRow(Grid, "txtSortOrder"), IHtmlInputElement).Value = "4"
+        client.Edit(Grid, "Hospital Course")
+        client.SetEditText(Grid, "txtEditReqTitle", "Course In Hospital")
+        client.SetEditText(Grid, "txtSortOrder", "4")
         client.Follow(client.InEditRow(Grid, "lnkUpdate"))
         Assert.NotNull(client.Row(Grid, "Course In Hospital"))
         Assert.Equal("Course Course In Hospital 4", PageClient.Scalar("SELECT concat_ws(' ', dtc_desc, dtc_displaydesc, dtn_sortorder) FROM discharge_report WHERE dtc_desc = 'Course'"))

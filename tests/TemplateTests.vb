@@ -14,11 +14,6 @@ Public Class TemplateTests
         client.Click(client.Field(Grid, "btnAddNew"))
     End Sub
 
-    Private Shared Function Edit(ByVal client As PageClient, ByVal Text As String) As PageClient
-        client.Follow(client.Row(Grid, Text).QuerySelector("a[id*=lnkEdit]"))
-        Return client
-    End Function
-
     <Fact>
     Public Sub AddNewStoresACustomTemplateOfTheDepartment()
         Dim client As New PageClient
@@ -40,13 +35,13 @@ Public Class TemplateTests
         Assert.Equal("0", PageClient.Scalar("SELECT count(*) FROM discharge_template WHERE dtc_dbcolumnname = 'NEWCOL'"))
 
         PageClient.Scalar("INSERT INTO discharge_template (dp_code, dtc_desc, dtc_dbcolumnname, dtc_displaydesc, dtn_sortorder, maintype, dtc_custom) VALUES ('GEN', 'Checked', 'CHECKED', 'Checked', 9, 'E', 'Y')")
-        Edit(New PageClient, "Checked")
         For Each c In {({"", "1", "CHECKED"}, "Must Enter Required Title"), ({"t", "", "CHECKED"}, "Must Enter Sort Order"),
                        ({"t", "123", "CHECKED"}, "Sort Order not more than two digits"), ({"t", "1", ""}, "Must Enter Column Name")}
-            client = Edit(New PageClient, "Checked")
-            CType(client.InEditRow(Grid, "txtEditReqTitle"), IHtmlInputElement).Value = c.Item1(0)
-            CType(client.InEditRow(Grid, "txtSortOrder"), IHtmlInputElement).Value = c.Item1(1)
-            CType(client.InEditRow(Grid, "txtEditColumnName"), IHtmlInputElement).Value = c.Item1(2)
+            client = New PageClient
+            client.Edit(Grid, "Checked")
+            client.SetEditText(Grid, "txtEditReqTitle", c.Item1(0))
+            client.SetEditText(Grid, "txtSortOrder", c.Item1(1))
+            client.SetEditText(Grid, "txtEditColumnName", c.Item1(2))
             client.Follow(client.InEditRow(Grid, "lnkUpdate"))
             Assert.Contains($"ShowError('Error','{c.Item2}", client.Source)
         Next
@@ -56,18 +51,19 @@ Public Class TemplateTests
     <Fact>
     Public Sub EditShowsTheRowsFieldsAndUpdateChangesThatRowOnly()
         PageClient.Scalar("INSERT INTO discharge_template (dp_code, dtc_desc, dtc_dbcolumnname, dtc_displaydesc, dtn_sortorder, maintype, dtc_custom) VALUES ('GEN', 'Own Notes', 'OWNNOTES', 'Own Notes', 8, 'E', 'Y')")
-        Dim client As PageClient = Edit(New PageClient, "Lab Results")
+        Dim client As New PageClient
+        client.Edit(Grid, "Lab Results")
         Assert.Null(client.InEditRow(Grid, "txtEditReqTitle"))
         Assert.Null(client.InEditRow(Grid, "txtEditColumnName"))
         client.Follow(client.InEditRow(Grid, "lnkCancel"))
         Assert.Null(client.Page.QuerySelector("a[id*=lnkUpdate]"))
 
-        Edit(client, "Own Notes")
-        CType(client.InEditRow(Grid, "txtEditColumnName"), IHtmlInputElement).Value = "OWNNOTES2"
-        CType(client.InEditRow(Grid, "txtEditReqTitle"), IHtmlInputElement).Value = "Own History"
-        CType(client.InEditRow(Grid, "txtSortOrder"), IHtmlInputElement).Value = "7"
-        CType(client.InEditRow(Grid, "txtEditRptTitle"), IHtmlInputElement).Value = "Own"
-        CType(client.InEditRow(Grid, "txtSortOrderRpt"), IHtmlInputElement).Value = "3"
+        client.Edit(Grid, "Own Notes")
+        client.SetEditText(Grid, "txtEditColumnName", "OWNNOTES2")
+        client.SetEditText(Grid, "txtEditReqTitle", "Own History")
+        client.SetEditText(Grid, "txtSortOrder", "7")
+        client.SetEditText(Grid, "txtEditRptTitle", "Own")
+        client.SetEditText(Grid, "txtSortOrderRpt", "3")
         CType(client.InEditRow(Grid, "SelectStatus"), IHtmlSelectElement).Value = "Inactive"
         CType(client.InEditRow(Grid, "chkTemplReqd"), IHtmlInputElement).IsChecked = True
         CType(client.InEditRow(Grid, "chkDSelect"), IHtmlInputElement).IsChecked = True
