@@ -34,6 +34,8 @@ Public Class EMR_DischargeMaster
             End If
 
         Catch ex1 As Exception
+            Dim GenFunc As New GenFunction
+            GenFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex1.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex1, "", "")
             Return "false"
 
         Finally
@@ -139,7 +141,7 @@ Public Class EMR_DischargeMaster
             RunScript(" Disablecontrols();")
 
         Catch ex As Exception
-
+            GenFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             dt.Dispose()
         Finally
 
@@ -269,7 +271,7 @@ Public Class EMR_DischargeMaster
             With disrptDtl
                 .Description = actualtitle
                 .EDate = DateTime.Now.ToString()
-                .DisplayDesc = ReqTitle.Text.Trim.Replace("'", "''")
+                .DisplayDesc = ReqTitle.Text.Trim
                 .SortOrder = SortOrder.Text.Trim
                 .SlNo = hidslno.Value
 
@@ -300,7 +302,7 @@ Public Class EMR_DischargeMaster
                         RunScript("ShowError('Error','Must Enter Column Name ');")
                         Exit Sub
                     Else
-                        .ColumnName = ColumName.Text.Trim.Replace("'", "''")
+                        .ColumnName = ColumName.Text.Trim
                     End If
 
                 End If
@@ -390,7 +392,7 @@ Public Class EMR_DischargeMaster
                     .SourceType = Left(.Description, 5) & "_" & CStr(.SortOrderRpt)
                 End With
 
-                bCheck = disrptbll.SearchDisSumColumn(disrptDtl.ColumnName.Trim.Replace("'", "''"))
+                bCheck = disrptbll.SearchDisSumColumn(disrptDtl.ColumnName.Trim)
                 If bCheck = True Then
                     RunScript("ShowError('Error','Column Name Already Exist')")
                     RunScript("  $('#grdDischargeMast_txtheadColumnName').focus();")
@@ -586,7 +588,7 @@ Public Class EMR_DischargeMaster
             End If
 
             With disrptDtl
-                .DisplayDesc = ReqTitle.Text.Trim.Replace("'", "''")
+                .DisplayDesc = ReqTitle.Text.Trim
                 .SortOrder = SortOrder.Text.Trim
                 .SlNo = hidslno.Value
                 .Status = "Y"
@@ -631,7 +633,7 @@ Public Class EMR_DischargeMaster
 
             End If
         Catch ex As Exception
-
+            GenFunc.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             dtdept.Dispose()
         Finally
             dtdept.Dispose()

@@ -85,11 +85,11 @@ Public Class ReportTests
         client.Follow(client.InEditRow(Grid, "lnkCancel"))
         Assert.Null(client.Page.QuerySelector($"#{Grid} a[id*=lnkUpdate]"))
         client.Edit(Grid, "Hospital Course")
-        client.SetEditText(Grid, "txtEditReqTitle", "Course In Hospital")
+        client.SetEditText(Grid, "txtEditReqTitle", "Patient's Course")
         client.SetEditText(Grid, "txtSortOrder", "4")
         client.Follow(client.InEditRow(Grid, "lnkUpdate"))
-        Assert.NotNull(client.Row(Grid, "Course In Hospital"))
-        Assert.Equal("Course Course In Hospital 4", PageClient.Scalar("SELECT concat_ws(' ', dtc_desc, dtc_displaydesc, dtn_sortorder) FROM discharge_report WHERE dtc_desc = 'Course'"))
+        Assert.NotNull(client.Row(Grid, "Patient's Course"))
+        Assert.Equal("Course Patient's Course 4", PageClient.Scalar("SELECT concat_ws(' ', dtc_desc, dtc_displaydesc, dtn_sortorder) FROM discharge_report WHERE dtc_desc = 'Course'"))
     End Sub
 
     <Fact>

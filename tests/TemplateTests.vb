@@ -60,7 +60,7 @@ Public Class TemplateTests
 
         client.Edit(Grid, "Own Notes")
         client.SetEditText(Grid, "txtEditColumnName", "OWNNOTES2")
-        client.SetEditText(Grid, "txtEditReqTitle", "Own History")
+        client.SetEditText(Grid, "txtEditReqTitle", "Own's History")
         client.SetEditText(Grid, "txtSortOrder", "7")
         client.SetEditText(Grid, "txtEditRptTitle", "Own")
         client.SetEditText(Grid, "txtSortOrderRpt", "3")
@@ -68,8 +68,8 @@ Public Class TemplateTests
         CType(client.InEditRow(Grid, "chkTemplReqd"), IHtmlInputElement).IsChecked = True
         CType(client.InEditRow(Grid, "chkDSelect"), IHtmlInputElement).IsChecked = True
         client.Follow(client.InEditRow(Grid, "lnkUpdate"))
-        Assert.NotNull(client.Row(Grid, "Own History"))
-        Assert.Equal("OWNNOTES2 Own History 7 N Own 3 Y Y", PageClient.Scalar("SELECT concat_ws(' ', dtc_dbcolumnname, dtc_displaydesc, dtn_sortorder, dtc_status, dtc_displaydescrpt, dtn_sortorderrpt, dtc_template, dtc_deathsum) FROM discharge_template WHERE dtc_desc = 'Own Notes'"))
+        Assert.NotNull(client.Row(Grid, "Own's History"))
+        Assert.Equal("OWNNOTES2 Own's History 7 N Own 3 Y Y", PageClient.Scalar("SELECT concat_ws(' ', dtc_dbcolumnname, dtc_displaydesc, dtn_sortorder, dtc_status, dtc_displaydescrpt, dtn_sortorderrpt, dtc_template, dtc_deathsum) FROM discharge_template WHERE dtc_desc = 'Own Notes'"))
         Assert.Equal("Final Diagnosis 1 Y", PageClient.Scalar("SELECT concat_ws(' ', dtc_displaydesc, dtn_sortorder, dtc_status) FROM discharge_template WHERE dtc_desc = 'Diagnosis'"))
     End Sub
 
