@@ -12,6 +12,7 @@ Public Class BrowserTests
         options.AddArguments("--headless", "--no-sandbox", "--disable-gpu", "--no-first-run", "--disable-background-networking", "--disable-component-update", "--disable-sync")
         Using driver As New ChromeDriver(ChromeDriverService.CreateDefaultService("/usr/bin", "chromedriver"), options)
             Dim wait As New WebDriverWait(driver, TimeSpan.FromSeconds(15))
+            wait.IgnoreExceptionTypes(GetType(StaleElementReferenceException))
             driver.Navigate().GoToUrl(PageClient.Url)
             driver.FindElement(By.XPath("//tr[contains(., 'Spare Notes')]//a[contains(@id, 'lnkEdit')]")).Click()
             wait.Until(Function(d) d.FindElement(By.CssSelector("#RowDelete input")).Displayed)
