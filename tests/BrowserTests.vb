@@ -3,7 +3,7 @@ Imports OpenQA.Selenium.Chrome
 Imports OpenQA.Selenium.Support.UI
 Imports Xunit
 
-''' <summary>The page's script in Debian's chromium: the delete box of an edit row and ShowError (jobs 5 and 13).</summary>
+''' <summary>The page's script in Debian's chromium: the delete box of an edit row and ShowError.</summary>
 Public Class BrowserTests
     <Fact>
     Public Sub DeleteBoxDeletesTheTemplateAndShowErrorShowsTheMessage()

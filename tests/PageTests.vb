@@ -1,7 +1,7 @@
 Imports AngleSharp.Html.Dom
 Imports Xunit
 
-''' <summary>Opening the page and showing a department (jobs 1, 2 and 7).</summary>
+''' <summary>Opening the page and showing a department.</summary>
 Public Class PageTests
     <Fact>
     Public Sub OpenShowsTheDoctorsDepartmentAndItsTemplates()

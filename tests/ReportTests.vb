@@ -2,7 +2,7 @@ Imports System.IO
 Imports AngleSharp.Html.Dom
 Imports Xunit
 
-''' <summary>The report's jobs: save the selection, add, edit and page its sections (jobs 8 to 12).</summary>
+''' <summary>The report: save the selection, add, edit and page its sections.</summary>
 Public Class ReportTests
     Private Const Grid As String = "GrdDisSummary"
 

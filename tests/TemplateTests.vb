@@ -2,7 +2,7 @@ Imports System.Net.Http
 Imports AngleSharp.Html.Dom
 Imports Xunit
 
-''' <summary>The template grid's jobs: add, edit, delete and page (jobs 3 to 6).</summary>
+''' <summary>The template grid: add, edit, delete and page.</summary>
 Public Class TemplateTests
     Private Const Grid As String = "grdDischargeMast"
 
