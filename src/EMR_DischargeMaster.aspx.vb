@@ -177,7 +177,7 @@ Public Class EMR_DischargeMaster
 
             If grdDischargeMast.Rows.Count > 0 Then
                 grdDischargeMast.EditIndex = e.NewEditIndex
-                Dim Rowindex As Integer = Convert.ToInt32(e.NewEditIndex)
+                Dim Rowindex As Integer = e.NewEditIndex
                 Dim gr As GridViewRow = grdDischargeMast.Rows(Rowindex)
                 LoadDischargeMaster()
 
@@ -284,7 +284,7 @@ Public Class EMR_DischargeMaster
                 .USCode = Session("UserCode")
                 .DpCode = CmbDept.Value
                 .DisplayDescRpt = DirectCast(grdDischargeMast.Rows(rowIndex).FindControl("txtEditRptTitle"), TextBox).Text
-                .SortOrderRpt = Val(sortorderrpt)
+                .SortOrderRpt = sortorderrpt
 
                 Dim chkTemplReqd As Boolean = DirectCast(grdDischargeMast.Rows(rowIndex).FindControl("chkTemplReqd"), HtmlInputCheckBox).Checked
                 If chkTemplReqd = True Then
@@ -389,7 +389,7 @@ Public Class EMR_DischargeMaster
                     .DisplayDescRpt = DirectCast(gvrow.FindControl("txtheadRptTitle"), TextBox).Text
                     .SortOrderRpt = DirectCast(gvrow.FindControl("txtheadsortOrderRpt"), TextBox).Text
                     .Type = DirectCast(gvrow.FindControl("hidHeadType"), HiddenField).Value
-                    .SourceType = Left(.Description, 5) & "_" & CStr(.SortOrderRpt)
+                    .SourceType = Left(.Description, 5) & "_" & .SortOrderRpt
                 End With
 
                 bCheck = disrptbll.SearchDisSumColumn(disrptDtl.ColumnName.Trim)
@@ -519,7 +519,7 @@ Public Class EMR_DischargeMaster
 
             If GrdDisSummary.Rows.Count > 0 Then
                 GrdDisSummary.EditIndex = e.NewEditIndex
-                Dim Rowindex As Integer = Convert.ToInt32(e.NewEditIndex)
+                Dim Rowindex As Integer = e.NewEditIndex
                 Dim gr As GridViewRow = GrdDisSummary.Rows(Rowindex)
                 LoadDischargeReport()
 
@@ -671,7 +671,7 @@ Public Class EMR_DischargeMaster
                     disrptDtl.SortOrder = Val(DirectCast(.Rows(r).FindControl("lblSortOrder"), Label).Text)
                     disrptDtl.DisplayDescRpt = DirectCast(.Rows(r).FindControl("lblRptTile"), Label).Text
                     disrptDtl.SortOrderRpt = Val(DirectCast(.Rows(r).FindControl("lblSortOrderRpt"), Label).Text)
-                    Dim chkTemplReqd As Boolean = Val(DirectCast(.Rows(r).FindControl("chkTemplReqd"), HtmlInputCheckBox).Checked)
+                    Dim chkTemplReqd As Boolean = DirectCast(.Rows(r).FindControl("chkTemplReqd"), HtmlInputCheckBox).Checked
                     If chkTemplReqd = True Then
                         disrptDtl.TemplateReqd = "Y"
                     Else
