@@ -3,7 +3,7 @@ Imports Cylaza.Sysatro.CAS.Core
 Imports System.Web
 Imports System.Web.UI
 Imports System.Web.UI.WebControls
-Imports System.Web.UI.scriptmanager
+Imports System.Web.UI.ScriptManager
 Imports System.Web.UI.HtmlControls
 Imports System.Web.Services
 
